@@ -1,0 +1,159 @@
+Imports Autodesk.AutoCAD.DatabaseServices
+Partial Public Class Utilities
+    ''' <summary>
+    ''' The ProgIDs carry a version suffix and must match a Civil 3D COM server registered on the
+    ''' machine, or GetInterfaceObject fails in every getter below.
+    ''' </summary>
+    Public Const Civil3DProgID As String = "AeccXUiLand.AeccApplication.4.0"
+    Public Const RoadwayProgID As String = "AeccXUiRoadway.AeccRoadwayApplication.4.0"
+    Public Const PipeProgID As String = "AeccXUiPipe.AeccPipeApplication.4.0"
+
+    Public Shared Function GetAcadApplication() As Object
+        Return Autodesk.AutoCAD.ApplicationServices.Application.AcadApplication
+    End Function
+
+    Public Shared Function GetAeccApplication() As Object
+        Dim acadApp As Autodesk.AutoCAD.Interop.AcadApplication = GetAcadApplication()
+        Return GetAeccApplication(acadApp)
+    End Function
+
+    ''' <summary>
+    ''' Each call fetches a new interface object and runs Init with the given AutoCAD application.
+    ''' Callers needing several Civil 3D calls should keep the returned object.
+    ''' </summary>
+    Public Shared Function GetAeccApplication(ByVal AcadApp As Object) As Object
+        Dim aeccApp As Autodesk.AECC.Interop.UiLand.IAeccApplication
+        aeccApp = AcadApp.GetInterfaceObject(Civil3DProgID)
+        aeccApp.Init(AcadApp)
+        Return aeccApp
+    End Function
+
+    Public Shared Function GetRoadwayApplication() As Object
+        Dim aeccApp As Autodesk.AECC.Interop.UiLand.AeccApplication = GetAeccApplication()
+        Dim aeccObj As Object = aeccApp
+        ' The roadway application comes from the land application object, not from AutoCAD. The
+        ' call is late-bound through Object.
+        Return aeccObj.GetInterfaceObject(RoadwayProgID)
+    End Function
+
+    Public Shared Function GetPipeApplication() As Object
+        Dim aeccApp As Autodesk.AECC.Interop.UiLand.AeccApplication = GetAeccApplication()
+        Return GetPipeApplication(aeccApp)
+    End Function
+
+    Public Shared Function GetPipeApplication(ByVal AeccApp As Object) As Object
+        Dim pipeApp As Autodesk.AECC.Interop.UiPipe.AeccPipeApplication
+        pipeApp = AeccApp.GetInterfaceObject(PipeProgID)
+        Return pipeApp
+    End Function
+
+    ''' <summary>
+    ''' Shifts high into the upper 32 bits and ORs in low, e.g. low 5, high 1 gives 4294967296 + 5 =
+    ''' 4294967301. Any bits of low above 32 are ORed into the high half too.
+    ''' </summary>
+    Public Shared Function ToLong(ByVal low As Long, ByVal high As Long) As Long
+        Dim result, highPart As Long
+        highPart = high << 32
+        result = low Or highPart
+        Return result
+    End Function
+
+    Public Shared Function CreateHandle(ByVal low As Long, ByVal high As Long) As Handle
+        Dim hdl As Handle
+        Dim value As Long = ToLong(low, high)
+        hdl = New Handle(value)
+        Return hdl
+    End Function
+
+    ''' <summary>
+    ''' Clones the object into ownerId, which may belong to another database. The IdMapping gives
+    ''' the id of the copy.
+    ''' </summary>
+    Public Shared Function WblockObject(ByVal srcId As ObjectId, ByVal ownerId As ObjectId, Optional ByVal drc As DuplicateRecordCloning = DuplicateRecordCloning.Replace) As ObjectId
+        Dim ids As New ObjectIdCollection()
+        ids.Add(srcId)
+        Dim mapping As New IdMapping()
+        srcId.Database.WblockCloneObjects(ids, ownerId, mapping, drc, False)
+        Return mapping(srcId).Value
+    End Function
+
+    Public Shared Function WblockObject(ByVal db As Database, ByVal hdl As Handle, ByVal ownerId As ObjectId, Optional ByVal drc As DuplicateRecordCloning = DuplicateRecordCloning.Replace) As ObjectId
+        ' createIfNotFound is False, so an unknown handle yields ObjectId.Null, which is turned
+        ' into a DeletedEntry exception.
+        Dim id As ObjectId = db.GetObjectId(False, hdl, 0)
+        If id = ObjectId.Null Then
+            Throw New Autodesk.AutoCAD.Runtime.Exception(Autodesk.AutoCAD.Runtime.ErrorStatus.DeletedEntry, "Object not found")
+        End If
+        Return WblockObject(id, ownerId, drc)
+    End Function
+
+    Public Shared Function WblockObject(ByVal dwgpath As String, ByVal srcdb As Database, ByVal hdl As Handle, Optional ByVal drc As DuplicateRecordCloning = DuplicateRecordCloning.Replace) As Handle
+        Dim targetDb As New Database(True, True)
+        ' The file is saved once up front so it exists on disk, and again after the commit to
+        ' write the cloned object.
+        targetDb.SaveAs(dwgpath, DwgVersion.AC1021)
+        Dim newHandle As Handle
+        Dim newId As ObjectId
+        Dim tr As Transaction = targetDb.TransactionManager.StartTransaction()
+        newId = ObjectId.Null
+        Try
+            Dim bt As BlockTable = tr.GetObject(targetDb.BlockTableId, OpenMode.ForRead)
+            Dim msId As ObjectId = bt(BlockTableRecord.ModelSpace)
+            newId = WblockObject(HostApplicationServices.WorkingDatabase, hdl, msId, drc)
+            tr.Commit()
+            targetDb.SaveAs(dwgpath, DwgVersion.AC1021)
+        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Throw ex
+        Finally
+            tr.Dispose()
+        End Try
+        newHandle = newId.Handle
+        targetDb.Dispose()
+        Return newHandle
+    End Function
+
+    Public Shared Sub CopyProfile(ByVal srcobj As Object, ByVal targetobj As Object)
+        Dim map As New Dictionary(Of Object, Object)
+    End Sub
+
+    Public Shared Sub ReplaceProfile(ByVal targetdwg As String, ByVal srcobj As Object, ByVal targetHandle As Handle)
+    End Sub
+
+    Public Shared Sub CopyAlignment(ByVal srcobj As Object, ByVal targetobj As Object)
+    End Sub
+
+    Public Shared Sub ReplaceAlignment(ByVal targetdwg As String, ByVal srcobj As Object, ByVal targetHandle As Handle)
+    End Sub
+
+    ''' <summary>
+    ''' Replaces the object at targetHandle in an existing drawing with a clone of sourceHandle.
+    ''' SwapIdWith runs before Erase, so the clone takes over the old object's id and handle, and
+    ''' references to it now reach the clone.
+    ''' </summary>
+    Public Shared Sub WblockObject(ByVal dwgpath As String, ByVal srcdb As Database, ByVal sourceHandle As Handle, ByVal targetHandle As Handle, Optional ByVal drc As DuplicateRecordCloning = DuplicateRecordCloning.Replace)
+        Dim targetDb As New Database(False, True)
+        targetDb.ReadDwgFile(dwgpath, System.IO.FileShare.ReadWrite, True, Nothing)
+        Dim tr As Transaction = targetDb.TransactionManager.StartTransaction()
+        Try
+            Dim bt As BlockTable = tr.GetObject(targetDb.BlockTableId, OpenMode.ForRead)
+            Dim ownerId, newId As ObjectId
+            Dim targetObj As DBObject
+            Dim targetId As ObjectId = targetDb.GetObjectId(False, targetHandle, 0)
+            ' openErased is True, so a target that is already erased can still be opened and
+            ' replaced.
+            targetObj = tr.GetObject(targetId, OpenMode.ForWrite, False, True)
+            ownerId = targetObj.OwnerId
+            newId = WblockObject(HostApplicationServices.WorkingDatabase, sourceHandle, ownerId, drc)
+            ' Xdata is not swapped. The extension dictionaries are swapped.
+            targetObj.SwapIdWith(newId, False, True)
+            targetObj.Erase()
+            tr.Commit()
+            targetDb.SaveAs(dwgpath, DwgVersion.AC1021)
+            targetDb.Dispose()
+        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Throw ex
+        Finally
+            tr.Dispose()
+        End Try
+    End Sub
+End Class
