@@ -318,7 +318,7 @@ Partial Class IntersectionForm
         Me.UpperLeftSecondarySlopeElev.Distance = 0
         Me.UpperLeftSecondarySlopeElev.Elevation = 0
         Me.UpperLeftSecondarySlopeElev.Location = New System.Drawing.Point(188, 5)
-        Me.UpperLeftSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.UpperLeftSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         Me.UpperLeftSecondarySlopeElev.Name = "UpperLeftSecondarySlopeElev"
         Me.UpperLeftSecondarySlopeElev.Size = New System.Drawing.Size(240, 89)
         Me.UpperLeftSecondarySlopeElev.Slope = -0.02!
@@ -330,7 +330,7 @@ Partial Class IntersectionForm
         Me.UpperLeftPrimarySlopeElev.Distance = 0
         Me.UpperLeftPrimarySlopeElev.Elevation = 0
         Me.UpperLeftPrimarySlopeElev.Location = New System.Drawing.Point(10, 168)
-        Me.UpperLeftPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.UpperLeftPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         Me.UpperLeftPrimarySlopeElev.Name = "UpperLeftPrimarySlopeElev"
         Me.UpperLeftPrimarySlopeElev.Size = New System.Drawing.Size(241, 94)
         Me.UpperLeftPrimarySlopeElev.Slope = -0.02!
@@ -361,7 +361,7 @@ Partial Class IntersectionForm
         Me.UpperRightPrimarySlopeElev.Distance = 0
         Me.UpperRightPrimarySlopeElev.Elevation = 0
         Me.UpperRightPrimarySlopeElev.Location = New System.Drawing.Point(205, 178)
-        Me.UpperRightPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.UpperRightPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         Me.UpperRightPrimarySlopeElev.Name = "UpperRightPrimarySlopeElev"
         Me.UpperRightPrimarySlopeElev.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.UpperRightPrimarySlopeElev.Size = New System.Drawing.Size(240, 94)
@@ -374,7 +374,7 @@ Partial Class IntersectionForm
         Me.UpperRightSecondarySlopeElev.Distance = 0
         Me.UpperRightSecondarySlopeElev.Elevation = 0
         Me.UpperRightSecondarySlopeElev.Location = New System.Drawing.Point(0, 5)
-        Me.UpperRightSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.UpperRightSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         Me.UpperRightSecondarySlopeElev.Name = "UpperRightSecondarySlopeElev"
         Me.UpperRightSecondarySlopeElev.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.UpperRightSecondarySlopeElev.Size = New System.Drawing.Size(241, 94)
@@ -406,7 +406,7 @@ Partial Class IntersectionForm
         Me.LowerLeftSecondarySlopeElev.Distance = 0
         Me.LowerLeftSecondarySlopeElev.Elevation = 0
         Me.LowerLeftSecondarySlopeElev.Location = New System.Drawing.Point(195, 197)
-        Me.LowerLeftSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.LowerLeftSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         Me.LowerLeftSecondarySlopeElev.Name = "LowerLeftSecondarySlopeElev"
         Me.LowerLeftSecondarySlopeElev.Size = New System.Drawing.Size(240, 94)
         Me.LowerLeftSecondarySlopeElev.Slope = -0.02!
@@ -418,7 +418,7 @@ Partial Class IntersectionForm
         Me.LowerLeftPrimarySlopeElev.Distance = 0
         Me.LowerLeftPrimarySlopeElev.Elevation = 0
         Me.LowerLeftPrimarySlopeElev.Location = New System.Drawing.Point(10, 5)
-        Me.LowerLeftPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.LowerLeftPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         Me.LowerLeftPrimarySlopeElev.Name = "LowerLeftPrimarySlopeElev"
         Me.LowerLeftPrimarySlopeElev.Size = New System.Drawing.Size(241, 94)
         Me.LowerLeftPrimarySlopeElev.Slope = -0.02!
@@ -477,7 +477,7 @@ Partial Class IntersectionForm
         Me.LowerRightPrimarySlopeElev.Distance = 0
         Me.LowerRightPrimarySlopeElev.Elevation = 0
         Me.LowerRightPrimarySlopeElev.Location = New System.Drawing.Point(205, 5)
-        Me.LowerRightPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.LowerRightPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         Me.LowerRightPrimarySlopeElev.Name = "LowerRightPrimarySlopeElev"
         Me.LowerRightPrimarySlopeElev.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.LowerRightPrimarySlopeElev.Size = New System.Drawing.Size(239, 94)
@@ -490,7 +490,7 @@ Partial Class IntersectionForm
         Me.LowerRightSecondarySlopeElev.Distance = 0
         Me.LowerRightSecondarySlopeElev.Elevation = 0
         Me.LowerRightSecondarySlopeElev.Location = New System.Drawing.Point(20, 197)
-        Me.LowerRightSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.LowerRightSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         Me.LowerRightSecondarySlopeElev.Name = "LowerRightSecondarySlopeElev"
         Me.LowerRightSecondarySlopeElev.RightToLeft = System.Windows.Forms.RightToLeft.Yes
         Me.LowerRightSecondarySlopeElev.Size = New System.Drawing.Size(241, 94)

@@ -98,13 +98,13 @@ Public Class IntersectionForm
         ' The four parameter sets must exist before SiteCombo.Document is set. Selecting a site
         ' raises the profile handlers, which read and replace them.
         m_UpperLeft = New CurbReturn.CurbReturnParameters
-        m_UpperLeft.Location = CurbReturn.CurbReturnEnum.UpperLeft
+        m_UpperLeft.Location = CurbReturn.CurbReturnEnum.MainLeftSecondaryLeft
         m_UpperRight = New CurbReturn.CurbReturnParameters
-        m_UpperRight.Location = CurbReturn.CurbReturnEnum.UpperRight
+        m_UpperRight.Location = CurbReturn.CurbReturnEnum.MainLeftSecondaryRight
         m_LowerLeft = New CurbReturn.CurbReturnParameters
-        m_LowerLeft.Location = CurbReturn.CurbReturnEnum.LowerLeft
+        m_LowerLeft.Location = CurbReturn.CurbReturnEnum.MainRightSecondaryLeft
         m_LowerRight = New CurbReturn.CurbReturnParameters
-        m_LowerRight.Location = CurbReturn.CurbReturnEnum.LowerRight
+        m_LowerRight.Location = CurbReturn.CurbReturnEnum.MainRightSecondaryRight
 
         ' Both combos get the same filter before any site is chosen, so their item lists match.
         ' SiteCombo_SelectedIndexChanged relies on this when it indexes Alignment2Combo by
@@ -514,41 +514,41 @@ Public Class IntersectionForm
         ' Method must be switched to Slope before SlopeChanged runs, because SlopeChanged writes
         ' only when the control's method is Slope. The handlers are called directly so the
         ' parameters follow the controls.
-        Me.UpperLeftPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.UpperLeftPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         MethodChanged(m_UpperLeft, UpperLeftPrimarySlopeElev, True)
         UpperLeftPrimarySlopeElev.Slope = slope
         SlopeChanged(m_UpperLeft, UpperLeftPrimarySlopeElev, True)
-        Me.UpperLeftSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.UpperLeftSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         MethodChanged(m_UpperLeft, UpperLeftSecondarySlopeElev, False)
         UpperLeftSecondarySlopeElev.Slope = slope
         SlopeChanged(m_UpperLeft, UpperLeftSecondarySlopeElev, False)
 
 
-        Me.UpperRightPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.UpperRightPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         MethodChanged(m_UpperRight, UpperRightPrimarySlopeElev, True)
         UpperRightPrimarySlopeElev.Slope = slope
         SlopeChanged(m_UpperRight, UpperRightPrimarySlopeElev, True)
-        Me.UpperRightSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.UpperRightSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         MethodChanged(m_UpperRight, UpperRightSecondarySlopeElev, False)
         UpperRightSecondarySlopeElev.Slope = slope
         SlopeChanged(m_UpperRight, UpperRightSecondarySlopeElev, False)
 
 
-        Me.LowerLeftPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.LowerLeftPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         MethodChanged(m_LowerLeft, LowerLeftPrimarySlopeElev, True)
         LowerLeftPrimarySlopeElev.Slope = slope
         SlopeChanged(m_LowerLeft, LowerLeftPrimarySlopeElev, True)
-        Me.LowerLeftSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.LowerLeftSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         MethodChanged(m_LowerLeft, LowerLeftSecondarySlopeElev, False)
         LowerLeftSecondarySlopeElev.Slope = slope
         SlopeChanged(m_LowerLeft, LowerLeftSecondarySlopeElev, False)
 
 
-        Me.LowerRightPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.LowerRightPrimarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         MethodChanged(m_LowerRight, LowerRightPrimarySlopeElev, True)
         LowerRightPrimarySlopeElev.Slope = slope
         SlopeChanged(m_LowerRight, LowerRightPrimarySlopeElev, True)
-        Me.LowerRightSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.Slope
+        Me.LowerRightSecondarySlopeElev.Method = CurbReturn.ElevationMethodEnum.BySlope
         MethodChanged(m_LowerRight, LowerRightSecondarySlopeElev, False)
         LowerRightSecondarySlopeElev.Slope = slope
         SlopeChanged(m_LowerRight, LowerRightSecondarySlopeElev, False)
@@ -706,7 +706,7 @@ Public Class IntersectionForm
                                  ByVal ctrl As SlopeElevationControl, _
                                  ByVal Primary As Boolean)
         Try
-            If ctrl.Method = CurbReturn.ElevationMethodEnum.Elevation Then
+            If ctrl.Method = CurbReturn.ElevationMethodEnum.ByElevation Then
                 If Primary Then
                     params.PrimaryElevationParameter = ctrl.Elevation
                 Else
@@ -721,7 +721,7 @@ Public Class IntersectionForm
                              ByVal ctrl As SlopeElevationControl, _
                              ByVal Primary As Boolean)
         Try
-            If ctrl.Method = CurbReturn.ElevationMethodEnum.Slope Then
+            If ctrl.Method = CurbReturn.ElevationMethodEnum.BySlope Then
                 If Primary Then
                     params.PrimaryElevationParameter = ctrl.Slope
                 Else
@@ -740,20 +740,20 @@ Public Class IntersectionForm
                               ByVal ctrl As SlopeElevationControl, _
                               ByVal Primary As Boolean)
         Try
-            If ctrl.Method = CurbReturn.ElevationMethodEnum.Slope Then
+            If ctrl.Method = CurbReturn.ElevationMethodEnum.BySlope Then
                 If Primary Then
-                    params.PrimaryElevationMethod = CurbReturn.ElevationMethodEnum.Slope
+                    params.PrimaryElevationMethod = CurbReturn.ElevationMethodEnum.BySlope
                     params.PrimaryElevationParameter = ctrl.Slope
                 Else
-                    params.SecondaryElevationMethod = CurbReturn.ElevationMethodEnum.Slope
+                    params.SecondaryElevationMethod = CurbReturn.ElevationMethodEnum.BySlope
                     params.SecondaryElevationParameter = ctrl.Slope
                 End If
             Else
                 If Primary Then
-                    params.PrimaryElevationMethod = CurbReturn.ElevationMethodEnum.Elevation
+                    params.PrimaryElevationMethod = CurbReturn.ElevationMethodEnum.ByElevation
                     params.PrimaryElevationParameter = ctrl.Elevation
                 Else
-                    params.SecondaryElevationMethod = CurbReturn.ElevationMethodEnum.Elevation
+                    params.SecondaryElevationMethod = CurbReturn.ElevationMethodEnum.ByElevation
                     params.SecondaryElevationParameter = ctrl.Elevation
                 End If
             End If
@@ -844,7 +844,7 @@ Public Class IntersectionForm
         If primary Then
             ctrl.Distance = params.PrimaryWidth
             ctrl.Method = params.PrimaryElevationMethod
-            If params.PrimaryElevationMethod = CurbReturn.ElevationMethodEnum.Slope Then
+            If params.PrimaryElevationMethod = CurbReturn.ElevationMethodEnum.BySlope Then
                 ctrl.Slope = params.PrimaryElevationParameter
             Else
                 ctrl.Elevation = params.PrimaryElevationParameter
@@ -852,7 +852,7 @@ Public Class IntersectionForm
         Else
             ctrl.Distance = params.SecondaryWidth
             ctrl.Method = params.SecondaryElevationMethod
-            If params.SecondaryElevationMethod = CurbReturn.ElevationMethodEnum.Slope Then
+            If params.SecondaryElevationMethod = CurbReturn.ElevationMethodEnum.BySlope Then
                 ctrl.Slope = params.SecondaryElevationParameter
             Else
                 ctrl.Elevation = params.SecondaryElevationParameter
@@ -889,7 +889,7 @@ Public Class IntersectionForm
                                         Profile1Combo.SelectedItem, _
                                         Alignment2Combo.SelectedItem, _
                                         Profile2Combo.SelectedItem, _
-                                        CurbReturn.CurbReturnEnum.UpperLeft)
+                                        CurbReturn.CurbReturnEnum.MainLeftSecondaryLeft)
 
                 If Not IsNothing(align) Then
                     ' The stored parameters are keyed by the curb return alignment's name.
@@ -912,7 +912,7 @@ Public Class IntersectionForm
                                         Profile1Combo.SelectedItem, _
                                         Alignment2Combo.SelectedItem, _
                                         Profile2Combo.SelectedItem, _
-                                        CurbReturn.CurbReturnEnum.UpperRight)
+                                        CurbReturn.CurbReturnEnum.MainLeftSecondaryRight)
                 If Not IsNothing(align) Then
 
                     id = dict.GetAt(align.Name)
@@ -933,7 +933,7 @@ Public Class IntersectionForm
                                         Profile1Combo.SelectedItem, _
                                         Alignment2Combo.SelectedItem, _
                                         Profile2Combo.SelectedItem, _
-                                        CurbReturn.CurbReturnEnum.LowerLeft)
+                                        CurbReturn.CurbReturnEnum.MainRightSecondaryLeft)
                 If Not IsNothing(align) Then
                     id = dict.GetAt(align.Name)
                     Dim x As Xrecord = trans.GetObject(id, OpenMode.ForRead)
@@ -952,7 +952,7 @@ Public Class IntersectionForm
                                         Profile1Combo.SelectedItem, _
                                         Alignment2Combo.SelectedItem, _
                                         Profile2Combo.SelectedItem, _
-                                        CurbReturn.CurbReturnEnum.LowerRight)
+                                        CurbReturn.CurbReturnEnum.MainRightSecondaryRight)
                 If Not IsNothing(align) Then
                     radius = GetCurbReturnRadius(align)
                     id = dict.GetAt(align.Name)
