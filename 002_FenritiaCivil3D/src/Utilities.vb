@@ -112,17 +112,41 @@ Partial Public Class Utilities
         Return newHandle
     End Function
 
+    ''' <summary>
+    ''' Replaces targetobj with a clone of srcobj, both in the open drawing; the clone keeps
+    ''' targetobj's id and handle.
+    ''' </summary>
     Public Shared Sub CopyProfile(ByVal srcobj As Object, ByVal targetobj As Object)
         Dim map As New Dictionary(Of Object, Object)
+        CopyObject(srcobj, targetobj)
     End Sub
 
     Public Shared Sub ReplaceProfile(ByVal targetdwg As String, ByVal srcobj As Object, ByVal targetHandle As Handle)
+        WblockObject(targetdwg, HostApplicationServices.WorkingDatabase, New Handle(Convert.ToInt64(srcobj.Handle, 16)), targetHandle)
     End Sub
 
     Public Shared Sub CopyAlignment(ByVal srcobj As Object, ByVal targetobj As Object)
+        CopyObject(srcobj, targetobj)
     End Sub
 
     Public Shared Sub ReplaceAlignment(ByVal targetdwg As String, ByVal srcobj As Object, ByVal targetHandle As Handle)
+        WblockObject(targetdwg, HostApplicationServices.WorkingDatabase, New Handle(Convert.ToInt64(srcobj.Handle, 16)), targetHandle)
+    End Sub
+
+    ''' <summary>
+    ''' As the drawing-file WblockObject below, within the open drawing: the clone swaps ids with
+    ''' the target, which is then erased.
+    ''' </summary>
+    Private Shared Sub CopyObject(ByVal srcobj As Object, ByVal targetobj As Object)
+        Dim db As Database = HostApplicationServices.WorkingDatabase
+        Using tr As Transaction = db.TransactionManager.StartTransaction()
+            Dim targetId As ObjectId = db.GetObjectId(False, New Handle(Convert.ToInt64(targetobj.Handle, 16)), 0)
+            Dim target As DBObject = tr.GetObject(targetId, OpenMode.ForWrite)
+            Dim newId As ObjectId = WblockObject(db, New Handle(Convert.ToInt64(srcobj.Handle, 16)), target.OwnerId)
+            target.SwapIdWith(newId, False, True)
+            target.Erase()
+            tr.Commit()
+        End Using
     End Sub
 
     ''' <summary>

@@ -134,7 +134,8 @@ Public Class DataShortcut
     ' identifiers for all objects within a database
     Public Property ObjectHandle() As Handle
         Get
-            Return Utilities.CreateHandle(m_HandleLow, m_HandleHigh)
+            ' The low half is read as unsigned, so its sign bit does not spill into the high half.
+            Return Utilities.CreateHandle(m_HandleLow And &HFFFFFFFFL, m_HandleHigh)
         End Get
         Set(ByVal value As Handle)
             ' The 64-bit handle is kept as two signed 32-bit halves. Shifting up and then down
@@ -155,7 +156,7 @@ Public Class DataShortcut
 
     Public Property ParentHandle() As Handle
         Get
-            Return Utilities.CreateHandle(m_ParentHandleLow, m_ParentHandleHigh)
+            Return Utilities.CreateHandle(m_ParentHandleLow And &HFFFFFFFFL, m_ParentHandleHigh)
         End Get
         Set(ByVal value As Handle)
             ' Uses the same split as ObjectHandle.
