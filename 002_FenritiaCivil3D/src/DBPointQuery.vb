@@ -298,7 +298,7 @@ Public Class DBPointQuery
             writer.WriteElementString("XColumnName", Me.XColumnName)
             writer.WriteElementString("YColumnName", Me.YColumnName)
             writer.WriteElementString("ZColumnName", Me.ZColumnName)
-            writer.WriteElementString("DefaultZ", Me.DefaultZValue.ToString())
+            writer.WriteElementString("DefaultZ", XmlConvert.ToString(Me.DefaultZValue))
             writer.WriteEndElement() 'QueryParameters
 
             writer.WriteStartElement("AttributeMap")
