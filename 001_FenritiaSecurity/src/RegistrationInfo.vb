@@ -44,7 +44,6 @@ Public Class RegistrationInfo
             Try
                 Dim rkey As RegistryKey = Registry.LocalMachine.OpenSubKey(Key, False)
                 Dim strDir As String = InstallationDirectory
-                strDir = CType(rkey.GetValue(m_strInstallKey), String)
                 rkey.Close()
 
                 ' The stored InstallDir is joined to the file name with no separator added, so it
