@@ -16,12 +16,6 @@ Namespace Autodesk.AutoCAD.Geometry
         Public Function Convert2d(ByVal plane As Plane) As Point2d
             Return New Point2d(X - plane.Origin.X, Y - plane.Origin.Y)
         End Function
-        Public Function DistanceTo(ByVal p As Point3d) As Double
-            Return Math.Sqrt((p.X - X) ^ 2 + (p.Y - Y) ^ 2 + (p.Z - Z) ^ 2)
-        End Function
-        Public Overrides Function ToString() As String
-            Return String.Format(CultureInfo.InvariantCulture, "({0},{1},{2})", X, Y, Z)
-        End Function
     End Structure
 
     Public Structure Point2d

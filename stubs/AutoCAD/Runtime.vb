@@ -8,9 +8,7 @@ Namespace Autodesk.AutoCAD.Runtime
         DeletedEntry
         WasErased
         NullObjectId
-        InvalidInput
         WrongDatabase
-        NotApplicable
         FileNotFound
     End Enum
 
