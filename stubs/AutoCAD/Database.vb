@@ -262,6 +262,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             root.Save(fileName)
         End Sub
 
+        ''' <summary>The kinds of drawing object, by the element name the file gives them.</summary>
+        Private Shared ReadOnly m_ObjectTypes As Dictionary(Of String, Type) =
+            GetType(DBObject).Assembly.GetTypes().Where(Function(x) GetType(DBObject).IsAssignableFrom(x) AndAlso Not x.IsAbstract).ToDictionary(Function(x) x.Name)
+
         Public Sub ReadDwgFile(ByVal fileName As String, ByVal mode As System.IO.FileShare, ByVal allowCPConversion As Boolean, ByVal password As String)
             If Not System.IO.File.Exists(fileName) Then Throw New Runtime.Exception(ErrorStatus.FileNotFound, fileName)
             Dim root As XElement = XElement.Load(fileName)
@@ -269,8 +273,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_BlockTable = Long.Parse(root.Attribute("blockTable").Value, NumberStyles.HexNumber)
             m_Nod = Long.Parse(root.Attribute("namedObjects").Value, NumberStyles.HexNumber)
             For Each e As XElement In root.Elements()
-                Dim t As Type = GetType(DBObject).Assembly.GetTypes().First(Function(x) x.Name = e.Name.LocalName AndAlso GetType(DBObject).IsAssignableFrom(x))
-                Dim o As DBObject = CType(Activator.CreateInstance(t, True), DBObject)
+                Dim o As DBObject = CType(Activator.CreateInstance(m_ObjectTypes(e.Name.LocalName), True), DBObject)
                 o.m_Db = Me
                 o.m_Handle = Long.Parse(e.Attribute("handle").Value, NumberStyles.HexNumber)
                 o.m_Owner = Long.Parse(Geo.Attr(e, "owner", "0"), NumberStyles.HexNumber)
