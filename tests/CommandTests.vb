@@ -92,6 +92,34 @@ Public Class CommandTests
     End Sub
 
     <Fact>
+    Public Sub SideStoredByElevationIsShownAgainAndKept()
+        Dim doc As Document = OpenDrawing(CrossingRoadways)
+        RunCommand(Sub(f)
+                       Dim side = Find(Of Controls.SlopeElevationControl)(f, "UpperRightSecondarySlopeElev")
+                       side.Method = CurbReturn.ElevationMethodEnum.ByElevation
+                       side.Elevation = 104
+                       Find(Of Button)(f, "OKButton").PerformClick()
+                   End Sub)
+        doc.Database.SaveAs(doc.Name, DwgVersion.AC1021)
+        doc = Application.DocumentManager.Open(doc.Name)
+        Dim shown As String = Nothing
+        RunCommand(Sub(f)
+                       Dim side = Find(Of Controls.SlopeElevationControl)(f, "UpperRightSecondarySlopeElev")
+                       shown = side.Method.ToString() & " " & side.Elevation
+                       Find(Of Button)(f, "OKButton").PerformClick()
+                   End Sub)
+        Assert.Equal("ByElevation 104", shown)
+        Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+            Dim dict As DBDictionary = tr.GetObject(CurbReturn.GetDictionaryId(doc.Database, False), OpenMode.ForRead)
+            Dim p As New CurbReturn.CurbReturnParameters(tr.GetObject(dict.GetAt(BaseName & "1"), OpenMode.ForRead))
+            Assert.Equal(CurbReturn.ElevationMethodEnum.ByElevation, p.SecondaryElevationMethod)
+            Assert.Equal(104, p.SecondaryElevationParameter)
+        End Using
+        Dim pvis = Site().Alignments.Item(BaseName & "1").Profiles.Item(CurbReturn.ProfileName).PVIs.Cast(Of AeccProfilePVI)()
+        Assert.Equal(104, pvis.Last().Elevation, 6)
+    End Sub
+
+    <Fact>
     Public Sub CancelLeavesTheDrawingAsItWas()
         Dim doc As Document = OpenDrawing(CrossingRoadways)
         RunCommand(Sub(f) Find(Of Button)(f, "CancelBtn").PerformClick())

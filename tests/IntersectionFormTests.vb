@@ -43,8 +43,8 @@ Public Class IntersectionFormTests
     End Function
 
     ' Main Street: y = 200, 100 + 0.02 * station; Oak Avenue: x = 200, 106 - 0.01 * station.
-    ' Radius 25, width 12, slope -0.02: the north-west kerb lines y = 212 and x = 188 meet the arc
-    ' at (163,212), Main station 163, and (188,237), Oak station 237; each elevation less 0.24.
+    ' Radius 25, width 12: the north-west kerb lines y = 212 and x = 188 meet the arc at (163,212),
+    ' Main station 163, and (188,237), Oak station 237; the bases are the centreline elevations there.
     <Fact>
     Public Sub OpensOnTheRoadwaysWithFourCornersFromTheFillet()
         Dim form = Dialog(CrossingRoadways,
@@ -56,10 +56,10 @@ Public Class IntersectionFormTests
                 For Each corner In {"UpperLeft", "UpperRight", "LowerLeft", "LowerRight"}
                     Assert.True(Ui.Find(f, corner & "Check").Checked)
                 Next
-                Assert.Equal({103.02, 103.39}, Bases(f, "UpperLeft"))
-                Assert.Equal({104.5, 103.39}, Bases(f, "UpperRight"))
-                Assert.Equal({103.02, 104.13}, Bases(f, "LowerLeft"))
-                Assert.Equal({104.5, 104.13}, Bases(f, "LowerRight"))
+                Assert.Equal({103.26, 103.63}, Bases(f, "UpperLeft"))
+                Assert.Equal({104.74, 103.63}, Bases(f, "UpperRight"))
+                Assert.Equal({103.26, 104.37}, Bases(f, "LowerLeft"))
+                Assert.Equal({104.74, 104.37}, Bases(f, "LowerRight"))
                 Click(f, "OKButton")
             End Sub)
         Assert.Equal(DialogResult.OK, form.DialogResult)
@@ -92,14 +92,35 @@ Public Class IntersectionFormTests
         Assert.Equal({103.5, 12, -0.05, 10}, {p.PrimaryElevationParameter, p.PrimaryWidth, p.SecondaryElevationParameter, p.SecondaryWidth})
     End Sub
 
+    ' The elevation a side shows in slope mode is the one the curb return is created with, and a
+    ' switch to Elevation with nothing typed keeps it.
+    <Fact>
+    Public Sub ShownElevationIsTheCreatedOneAndSurvivesAMethodSwitch()
+        Dim shown As Double() = Nothing
+        Dim form = Dialog(CrossingRoadways,
+            Sub(f)
+                Dim primary = Ui.Find(f, "UpperLeftPrimarySlopeElev"), secondary = Ui.Find(f, "UpperLeftSecondarySlopeElev")
+                Ui.Find(secondary, "ElevRadio").PerformClick()
+                shown = {primary.Elevation, secondary.Elevation}
+                Click(f, "OKButton")
+            End Sub)
+        Assert.Equal(103.02, shown(0), 6) : Assert.Equal(103.39, shown(1), 6)
+        Dim cr As New CurbReturn
+        cr.Compute(New CurbReturn.IntersectionRoadway With {.Alignment = form.PrimaryAlignment, .Profile = form.PrimaryProfile},
+                   New CurbReturn.IntersectionRoadway With {.Alignment = form.SecondaryAlignment, .Profile = form.SecondaryProfile},
+                   form.SelectedCurbReturns(0))
+        Assert.Equal(shown(0), cr.CurveData.StartElevation, 6)
+        Assert.Equal(shown(1), cr.CurveData.EndElevation, 6)
+    End Sub
+
     ' Radius 30: arc centre (158,242), ends (158,212) at Main station 158 and (188,242) at Oak station 242.
     <Fact>
     Public Sub RadiusBoxRecomputesItsCornerAndOkRefusesNoRadius()
         Dim form = Dialog(CrossingRoadways,
             Sub(f)
                 Ui.TypeIn(f, "UpperLeftRadius", "30")
-                Assert.Equal({102.92, 103.34}, Bases(f, "UpperLeft"))
-                Assert.Equal({104.5, 103.39}, Bases(f, "UpperRight"))
+                Assert.Equal({103.16, 103.58}, Bases(f, "UpperLeft"))
+                Assert.Equal({104.74, 103.63}, Bases(f, "UpperRight"))
                 Assert.Equal({"Error: Radius must be greater than zero."}, MessagesFrom(Sub() Ui.TypeIn(f, "UpperLeftRadius", "0")))
                 Assert.Equal({"Error: You must set a radius greater than zero for all selected curb returns."}, Click(f, "OKButton"))
                 Assert.True(f.Visible)
@@ -148,8 +169,8 @@ Public Class IntersectionFormTests
                 Assert.Equal({True, True, False, False},
                              {"UpperLeft", "UpperRight", "LowerLeft", "LowerRight"}.Select(Function(c) CBool(Ui.Find(f, c & "Check").Checked)))
                 Assert.Equal("30", Ui.Find(f, "UpperLeftRadius").Text)
-                Assert.Equal({102.92, 103.34}, Bases(f, "UpperLeft"))
-                Assert.Equal({104.4, 103.44}, Bases(f, "UpperRight"))
+                Assert.Equal({103.16, 103.58}, Bases(f, "UpperLeft"))
+                Assert.Equal({104.64, 103.68}, Bases(f, "UpperRight"))
                 Assert.True(f.Visible)
                 Click(f, "OKButton")
             End Sub)

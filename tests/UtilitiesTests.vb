@@ -158,18 +158,31 @@ Public Class UtilitiesTests
         Assert.Equal(Autodesk.AutoCAD.Runtime.ErrorStatus.DeletedEntry, ex.ErrorStatus)
     End Sub
 
+    ''' <summary>The source drawing is read from its own file, not the open one: both drawing-file
+    ''' overloads clone its Elm Road, not the open drawing's Main Street at the same handle.</summary>
     <Fact>
-    Public Sub WblockObjectWritesNewDrawing()
-        Dim db As Database = OpenDrawing(CrossingRoadways).Database
+    Public Sub WblockObjectClonesFromTheSourceDrawingIntoDrawingFiles()
+        OpenDrawing(CrossingRoadways)
+        Dim srcdb As New Database(False, True)
+        srcdb.ReadDwgFile(WriteDrawing("<AeccSite handle='10' name='Uptown'/><AeccAlignment handle='11' owner='10' name='Elm Road'><Tangent start='0,0' end='300,0'/></AeccAlignment>"),
+                          IO.FileShare.Read, True, Nothing)
         Dim path As String = WriteDrawing("")
-        Dim h As Handle = Utilities.WblockObject(path, db, New Handle(&H11))
+        Dim h As Handle = Utilities.WblockObject(path, srcdb, New Handle(&H11))
         Dim target As New Database(False, True)
         target.ReadDwgFile(path, IO.FileShare.Read, True, Nothing)
         Dim a As AeccAlignment = Open(target, h.Value)
-        Assert.Equal("Main Street", a.Name)
-        Assert.Equal(400.0, a.Length)
+        Assert.Equal("Elm Road", a.Name)
+        Assert.Equal(300.0, a.Length)
         Dim bt As BlockTable = Open(target, target.BlockTableId.Handle.Value)
         Assert.Equal(bt(BlockTableRecord.ModelSpace), a.OwnerId)
+
+        path = WriteDrawing(CrossingRoadways)
+        Utilities.WblockObject(path, srcdb, New Handle(&H11), New Handle(&H13))
+        target = New Database(False, True)
+        target.ReadDwgFile(path, IO.FileShare.Read, True, Nothing)
+        Dim replaced As AeccAlignment = Open(target, &H13)
+        Assert.Equal("Elm Road", replaced.Name)
+        Assert.Equal("Downtown", replaced.Parent.Name)
     End Sub
 
     <Fact>

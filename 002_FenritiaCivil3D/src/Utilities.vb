@@ -99,7 +99,7 @@ Partial Public Class Utilities
         Try
             Dim bt As BlockTable = tr.GetObject(targetDb.BlockTableId, OpenMode.ForRead)
             Dim msId As ObjectId = bt(BlockTableRecord.ModelSpace)
-            newId = WblockObject(HostApplicationServices.WorkingDatabase, hdl, msId, drc)
+            newId = WblockObject(srcdb, hdl, msId, drc)
             tr.Commit()
             targetDb.SaveAs(dwgpath, DwgVersion.AC1021)
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
@@ -167,7 +167,7 @@ Partial Public Class Utilities
             ' replaced.
             targetObj = tr.GetObject(targetId, OpenMode.ForWrite, False, True)
             ownerId = targetObj.OwnerId
-            newId = WblockObject(HostApplicationServices.WorkingDatabase, sourceHandle, ownerId, drc)
+            newId = WblockObject(srcdb, sourceHandle, ownerId, drc)
             ' Xdata is not swapped. The extension dictionaries are swapped.
             targetObj.SwapIdWith(newId, False, True)
             targetObj.Erase()

@@ -636,10 +636,10 @@ Public Class IntersectionForm
                 SecondaryCtrl.BaseElevation = 0
                 SetBaseElevations = False
             Else
-                ' The primary side takes the curve's start elevation and the secondary side its
-                ' end elevation.
-                PrimaryCtrl.BaseElevation = cr.CurveData.StartElevation
-                SecondaryCtrl.BaseElevation = cr.CurveData.EndElevation
+                ' Each side's base is its roadway's centreline elevation at the curve's end; the
+                ' control adds slope x width to it.
+                PrimaryCtrl.BaseElevation = primaryRoadway.Profile.ElevationAt(cr.CurveData.PCStation)
+                SecondaryCtrl.BaseElevation = secondaryRoadway.Profile.ElevationAt(cr.CurveData.PTStation)
             End If
         Catch
             SetBaseElevations = False
@@ -839,24 +839,24 @@ Public Class IntersectionForm
     Private Sub DisplayValues(ByVal ctrl As SlopeElevationControl, _
                               ByVal params As CurbReturn.CurbReturnParameters, _
                               ByVal primary As Boolean)
-        ' Method is set before the value so the control shows the field that matches the stored
-        ' parameter.
+        ' The value is set before the method: switching the method raises MethodChanged, which
+        ' copies the control's value into the parameters, so the stored value must be shown first.
         If primary Then
             ctrl.Distance = params.PrimaryWidth
-            ctrl.Method = params.PrimaryElevationMethod
             If params.PrimaryElevationMethod = CurbReturn.ElevationMethodEnum.BySlope Then
                 ctrl.Slope = params.PrimaryElevationParameter
             Else
                 ctrl.Elevation = params.PrimaryElevationParameter
             End If
+            ctrl.Method = params.PrimaryElevationMethod
         Else
             ctrl.Distance = params.SecondaryWidth
-            ctrl.Method = params.SecondaryElevationMethod
             If params.SecondaryElevationMethod = CurbReturn.ElevationMethodEnum.BySlope Then
                 ctrl.Slope = params.SecondaryElevationParameter
             Else
                 ctrl.Elevation = params.SecondaryElevationParameter
             End If
+            ctrl.Method = params.SecondaryElevationMethod
         End If
     End Sub
 
