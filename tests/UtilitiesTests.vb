@@ -27,6 +27,13 @@ Public Class UtilitiesTests
         Return db.TransactionManager.GetObject(db.GetObjectId(False, New Handle(handle), 0), OpenMode.ForRead)
     End Function
 
+    ''' <summary>A drawing file read into a database of its own, beside the open one.</summary>
+    Private Shared Function Read(ByVal path As String) As Database
+        Dim db As New Database(False, True)
+        db.ReadDwgFile(path, IO.FileShare.Read, True, Nothing)
+        Return db
+    End Function
+
     Private Shared Function Output(ByVal action As Action) As String
         Dim w As New IO.StringWriter, old As IO.TextWriter = Console.Out
         Console.SetOut(w)
@@ -163,13 +170,10 @@ Public Class UtilitiesTests
     <Fact>
     Public Sub WblockObjectClonesFromTheSourceDrawingIntoDrawingFiles()
         OpenDrawing(CrossingRoadways)
-        Dim srcdb As New Database(False, True)
-        srcdb.ReadDwgFile(WriteDrawing("<AeccSite handle='10' name='Uptown'/><AeccAlignment handle='11' owner='10' name='Elm Road'><Tangent start='0,0' end='300,0'/></AeccAlignment>"),
-                          IO.FileShare.Read, True, Nothing)
+        Dim srcdb As Database = Read(WriteDrawing("<AeccSite handle='10' name='Uptown'/><AeccAlignment handle='11' owner='10' name='Elm Road'><Tangent start='0,0' end='300,0'/></AeccAlignment>"))
         Dim path As String = WriteDrawing("")
         Dim h As Handle = Utilities.WblockObject(path, srcdb, New Handle(&H11))
-        Dim target As New Database(False, True)
-        target.ReadDwgFile(path, IO.FileShare.Read, True, Nothing)
+        Dim target As Database = Read(path)
         Dim a As AeccAlignment = Open(target, h.Value)
         Assert.Equal("Elm Road", a.Name)
         Assert.Equal(300.0, a.Length)
@@ -178,8 +182,7 @@ Public Class UtilitiesTests
 
         path = WriteDrawing(CrossingRoadways)
         Utilities.WblockObject(path, srcdb, New Handle(&H11), New Handle(&H13))
-        target = New Database(False, True)
-        target.ReadDwgFile(path, IO.FileShare.Read, True, Nothing)
+        target = Read(path)
         Dim replaced As AeccAlignment = Open(target, &H13)
         Assert.Equal("Elm Road", replaced.Name)
         Assert.Equal("Downtown", replaced.Parent.Name)
@@ -192,8 +195,7 @@ Public Class UtilitiesTests
                     "<AeccProfile handle='12' owner='11' name='Elm Road FG'><PVI station='0' elevation='50'/><PVI station='300' elevation='56'/></AeccProfile>")
         Utilities.ReplaceAlignment(path, Obj(&H11), New Handle(&H13))
         Utilities.ReplaceProfile(path, Obj(&H12), New Handle(&H12))
-        Dim db As New Database(False, True)
-        db.ReadDwgFile(path, IO.FileShare.Read, True, Nothing)
+        Dim db As Database = Read(path)
         Dim elm As AeccAlignment = Open(db, &H13)
         Assert.Equal("Elm Road", elm.Name)
         Assert.Equal(300.0, elm.Length)
