@@ -30,22 +30,26 @@ Public Class ControlsTests
         Dim f As New Form
         f.Controls.Add(c)
         f.Show()
-        ' The end point on the start point in plan is refused and asked again.
-        Answer("0,0,10", "0,0,5", "10,0,9.8")
+        ' The end point on the start point in plan is refused and asked again; the ground then falls
+        ' 0.1 over 8. Each box left as it shows its picked value keeps the exact value.
+        Answer("0,0,10", "0,0,5", "8,0,9.9")
         Ui.Find(c, "SlopeButton").PerformClick()
-        Assert.Equal(0.02, c.Slope, 9)
-        Assert.Equal(100.24, c.Elevation, 9)
+        Ui.TypeIn(c, "SlopeEdit", Ui.Find(c, "SlopeEdit").Text)
+        Assert.Equal(-0.0125, c.Slope, 9)
+        Assert.Equal(99.85, c.Elevation, 9)
 
         c.Method = CurbReturn.ElevationMethodEnum.ByElevation
-        Answer("5,5,101.5")
+        Answer("5,5,101.456")
         Ui.Find(c, "ElevButton").PerformClick()
-        Assert.Equal(101.5, c.Elevation, 9)
-        Assert.Equal(0.125, c.Slope, 9)
+        Ui.TypeIn(c, "ElevEdit", Ui.Find(c, "ElevEdit").Text)
+        Assert.Equal(101.456, c.Elevation, 9)
+        Assert.Equal(1.456 / 12, c.Slope, 9)
 
-        Answer("1,1,0", "4,5,7")
+        Answer("1,1,0", "2,2,7")
         Ui.Find(c, "PickButton").PerformClick()
-        Assert.Equal(5.0, c.Distance, 9)
-        Assert.Equal(0.3, c.Slope, 9)
+        Ui.TypeIn(c, "DistanceEdit", Ui.Find(c, "DistanceEdit").Text)
+        Assert.Equal(Math.Sqrt(2), c.Distance, 9)
+        Assert.Equal(1.456 / Math.Sqrt(2), c.Slope, 9)
         Assert.True(f.Visible)
         f.Close()
     End Sub
@@ -58,8 +62,9 @@ Public Class ControlsTests
         Assert.True(button.Left < edit.Left AndAlso edit.Left < radio.Left)
         Assert.True(pick.Left < dist.Left AndAlso dist.Left < label.Left)
         Assert.Equal(edit.Left, Ui.Find(c, "DistanceControl1").Left + dist.Left)
-        Assert.True(button.TabIndex < edit.TabIndex AndAlso edit.TabIndex < radio.TabIndex)
-        Assert.True(Ui.Find(c, "SlopeRadio").TabIndex > radio.TabIndex)
+        ' Tab follows the reading order, from the right, the slope row first.
+        Assert.True(radio.TabIndex < edit.TabIndex AndAlso edit.TabIndex < button.TabIndex)
+        Assert.True(Ui.Find(c, "SlopeButton").TabIndex < radio.TabIndex)
         Assert.Equal(HorizontalAlignment.Right, edit.TextAlign)
 
         c.RightToLeft = RightToLeft.No

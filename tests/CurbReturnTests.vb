@@ -60,6 +60,16 @@ Public Class CurbReturnTests
         Assert.Same(good, cr.Parameters)
         Assert.Same(curve, cr.CurveData)
         Assert.Equal(163, cr.CurveData.PC(0), 6)
+
+        ' An AutoCAD error while the kerb lines are worked out (here the roadway polylines are
+        ' looked up in another working drawing) fails the compute too.
+        HostApplicationServices.WorkingDatabase = New Database(True, True)
+        Try
+            Assert.False(cr.Compute(Road("Downtown", "Main Street"), Road("Downtown", "Oak Avenue"), other))
+        Finally
+            HostApplicationServices.WorkingDatabase = Nothing
+        End Try
+        Assert.Same(curve, cr.CurveData)
     End Sub
 
     <Fact>
@@ -102,6 +112,19 @@ Public Class CurbReturnTests
             Assert.IsType(Of DBDictionary)(tr.GetObject(id, OpenMode.ForRead))
         End Using
         Assert.Equal(id, CurbReturn.GetDictionaryId(db, True))
+    End Sub
+
+    ' Oak Avenue falling at 2% (108 at station 0): both ends at 103.02, the grade lines rise from
+    ' both ends alike, 0.02 and 0.02 back, and meet half-way along the arc.
+    <Fact>
+    Public Sub CreateBreaksTheGradeWhereEqualGradesMeet()
+        Dim doc As Document = OpenDrawing(CrossingRoadways.Replace("elevation='106'/><PVI station='400' elevation='102'", "elevation='108'/><PVI station='400' elevation='100'"))
+        Dim cr As New CurbReturn
+        Assert.True(cr.Create(doc.Database, Road("Downtown", "Main Street"), Road("Downtown", "Oak Avenue"), New CurbReturn.CurbReturnParameters, "0", "Standard", "Standard"))
+        Dim half As Double = 25 * Math.PI / 4
+        Dim pvis = CType(cr.Profile, AeccProfile).PVIs.Cast(Of AeccProfilePVI)().ToList()
+        Assert.Equal(3, pvis.Count)
+        Assert.Equal(half, pvis(1).Station, 6) : Assert.Equal(103.02 + 0.02 * half, pvis(1).Elevation, 6)
     End Sub
 
     ' North-west corner, defaults (radius 25, widths 12, slopes -0.02): PC (163,212), PT (188,237),

@@ -151,13 +151,15 @@ Public Class PointImportTests
         Dim doc As Document = OpenDrawing("<BlockTableRecord handle='20' owner='1' name='TREE'/><DBPoint handle='21' owner='20' position='0,0,0'/>" &
             "<AttributeDefinition handle='22' owner='20' position='2,1,0' tag='SPECIES' height='0.5'/><AttributeDefinition handle='23' owner='20' position='0,-1,0.5' tag='HEIGHT'/>")
         Dim map As New Specialized.NameValueCollection From {{"SPECIES", "kind"}, {"HEIGHT", "h"}}
-        Dim r = Rows("x,y,z,kind,h", "100,50,0,Oak,12", ",3,1,Elm,4", "200,80,-,Ash,7")
+        Dim r = Rows("x,y,z,kind,h", "100,50,0,Oak,12", ",3,1,Elm,4", "200,80,-,Ash,7", "300,90,1,-,5")
         Assert.Empty(MessagesFrom(Sub() Utilities.Points.AddBlocks(r, P, "TREE", map)))
         Dim refs = InModel(Of BlockReference)(doc.Database)
-        Assert.Equal({New Point3d(100, 50, 0), New Point3d(200, 80, 9.5)}, refs.Select(Function(b) b.Position).ToArray())
+        Assert.Equal({New Point3d(100, 50, 0), New Point3d(200, 80, 9.5), New Point3d(300, 90, 1)}, refs.Select(Function(b) b.Position).ToArray())
         Dim atts = refs.Select(Function(b) b.AttributeCollection.Select(Function(id) CType(doc.Database.TransactionManager.GetObject(id, OpenMode.ForRead), AttributeReference)).ToList()).ToList()
         Assert.Equal({"SPECIES=Oak", "HEIGHT=12"}, atts(0).Select(Function(a) a.Tag & "=" & a.TextString).ToArray())
         Assert.Equal({"SPECIES=Ash", "HEIGHT=7"}, atts(1).Select(Function(a) a.Tag & "=" & a.TextString).ToArray())
+        ' A row without a species still gets its block and its height.
+        Assert.Equal({"HEIGHT=5"}, atts(2).Select(Function(a) a.Tag & "=" & a.TextString).ToArray())
         Assert.Equal({New Point3d(102, 51, 0), New Point3d(100, 49, 0.5)}, atts(0).Select(Function(a) a.Position).ToArray())
         Assert.Equal({New Point3d(202, 81, 9.5), New Point3d(200, 79, 10)}, atts(1).Select(Function(a) a.Position).ToArray())
         Assert.Equal(0.5, atts(0)(0).Height)

@@ -35,6 +35,13 @@ Public Class ProjectsTests
         list.FileName = IO.Path.ChangeExtension(saved.FileName, ".2.xml")
         list.Save()
         Assert.Equal(IO.File.ReadAllText(saved.FileName), IO.File.ReadAllText(list.FileName))
+
+        Dim empty As New DataShortcutList(saved.FileName) With {.ProjectDescription = "New project"}
+        empty.Save()
+        list.FileName = saved.FileName
+        list.Load()
+        Assert.Equal("New project", list.ProjectDescription)
+        Assert.Empty(list.List)
     End Sub
 
     <Fact>
@@ -82,7 +89,7 @@ Public Class ProjectsTests
             "<?xml version='1.0'?>" & vbLf & "<WorkingFolders>" & vbLf & " <Folder>" & vbLf & "  <VirtualPath>/Projects/</VirtualPath>" & vbLf &
             "  <PhysicalPath>C:\Civil 3D Projects\</PhysicalPath>" & vbLf & " </Folder>" & vbLf & "</WorkingFolders>")
         IO.File.WriteAllText(IO.Path.Combine(folder, "ProjectsSelectInfo.xml"),
-            "<ProjectsSelectInfo>" & vbLf & " <Server name='vault1'><Vault name='Roads' activeProjectID='42'/></Server>" & vbLf & "</ProjectsSelectInfo>")
+            "<ProjectsSelectInfo>" & vbLf & " <Server name='vault1' activeProjectID='42'>" & vbLf & "  <Vault name='Roads'/>" & vbLf & " </Server>" & vbLf & "</ProjectsSelectInfo>")
         IO.File.WriteAllText(IO.Path.Combine(folder, "Login.xml"),
             "<LoginPreferences>" & vbLf & " <DefaultLogin>" & vbLf & "  <UserName>jsmith</UserName>" & vbLf & "  <Server>vault1</Server>" & vbLf &
             "  <VaultName>Roads</VaultName>" & vbLf & " </DefaultLogin>" & vbLf & "</LoginPreferences>")

@@ -450,6 +450,8 @@ Public Class CurbReturn
                     fillet.EndElevation = params.SecondaryElevationParameter
                 End If
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                ' Passed on to the outer handler, which sets the fillet to Nothing.
+                Throw
             Finally
                 If Not IsNothing(poly1) Then
                     poly1.Dispose()
@@ -565,6 +567,8 @@ Public Class CurbReturn
                 PVIs = Profile.PVIs
             End If
         Catch ex As System.Exception
+            ' Passed on, so that Create reports the failure.
+            Throw
         End Try
         If IsNothing(Profile) Then Return Profile
 
@@ -614,7 +618,8 @@ Public Class CurbReturn
             ' The secondary grade is negated so that it reads as running back from the curve end
             ' toward the start, which is the form the formula below expects.
             grade2 = -grade2
-            If grade1 <> grade2 Then
+            ' The two grade lines meet unless they are parallel, when grade1 + grade2 is zero.
+            If grade1 + grade2 <> 0 Then
                 ' The grade break is where the line rising from the start at grade1 meets the line
                 ' rising back from the end at grade2. The formula takes the start station as zero
                 ' and the end station as align.Length. Example: Start 100.00, End 101.00, grade1

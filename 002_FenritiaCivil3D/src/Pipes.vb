@@ -142,7 +142,7 @@ Partial Public Class Utilities
         Public Shared Sub MatchInverts(ByVal Struct As Object, ByVal InvertToModify As ModifyInvertEnum, ByVal ModifyMethod As MatchInvertMethodEnum, ByVal Value As Double)
             ' For InvertIn, every other connected pipe takes the outgoing pipe's invert and Value
             ' is ignored. For InvertOut, only the outgoing pipe is set to Value. With no outgoing
-            ' pipe, InvertIn ends in the "not connected" exception.
+            ' pipe, InvertIn ends in the "not connected" exception and InvertOut in its own.
             Dim CurrentPipe As Aecc.Pipe.AeccPipe = GetPipeOut(Struct)
 
             If (InvertToModify = ModifyInvertEnum.InvertIn) Then
@@ -156,6 +156,9 @@ Partial Public Class Utilities
                     End If
                 Next
             Else
+                If CurrentPipe Is Nothing Then
+                    Throw New System.Exception("No pipe flows out of the structure")
+                End If
                 SetInvert(Struct, CurrentPipe, Value, ModifyMethod)
             End If
 

@@ -76,7 +76,7 @@ Partial Public Class Utilities
             ' unchanged.
             Dim AeccApp As Autodesk.AECC.Interop.UiLand.AeccApplication = Utilities.GetAeccApplication()
             Dim AeccDoc As Autodesk.AECC.Interop.UiLand.AeccDocument = AeccApp.ActiveDocument
-            Dim xyz(3) As Double
+            Dim xyz(2) As Double
 
 
             Try
@@ -205,10 +205,9 @@ Partial Public Class Utilities
                                 Try
                                     Dim key As String
                                     ' An attribute is appended only once its value is found. A
-                                    ' DBNull value raises an ApplicationException, and a null map
-                                    ' raises a NullReferenceException. The inner catch handles
-                                    ' only AutoCAD exceptions, so either one ends the whole import
-                                    ' at the outer handler with nothing committed.
+                                    ' DBNull value raises an ApplicationException, and an unmapped
+                                    ' tag or a null map fails the lookup. The inner catch skips that
+                                    ' attribute, and the block and the other rows are still added.
                                     key = map.Get(attdef.Tag)
                                     Dim str As Object = reader.Item(key)
                                     If str Is DBNull.Value Then
@@ -223,7 +222,7 @@ Partial Public Class Utilities
                                     ' itself above.
                                     Dim id2 As ObjectId = Block.AttributeCollection.AppendAttribute(attrib)
                                     tr.AddNewlyCreatedDBObject(attrib, True)
-                                Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                                Catch ex As System.Exception
                                 End Try
                             End If
                         Next

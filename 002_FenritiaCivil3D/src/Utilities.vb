@@ -102,13 +102,13 @@ Partial Public Class Utilities
             newId = WblockObject(srcdb, hdl, msId, drc)
             tr.Commit()
             targetDb.SaveAs(dwgpath, DwgVersion.AC1021)
+            newHandle = newId.Handle
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Throw ex
         Finally
             tr.Dispose()
+            targetDb.Dispose()
         End Try
-        newHandle = newId.Handle
-        targetDb.Dispose()
         Return newHandle
     End Function
 
@@ -172,12 +172,14 @@ Partial Public Class Utilities
             targetObj.SwapIdWith(newId, False, True)
             targetObj.Erase()
             tr.Commit()
+            ' The drawing is read in whole and its file closed, so that it can be saved over.
+            targetDb.CloseInput(True)
             targetDb.SaveAs(dwgpath, DwgVersion.AC1021)
-            targetDb.Dispose()
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Throw ex
         Finally
             tr.Dispose()
+            targetDb.Dispose()
         End Try
     End Sub
 End Class

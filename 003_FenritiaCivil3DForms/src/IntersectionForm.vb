@@ -181,12 +181,13 @@ Public Class IntersectionForm
     End Sub
 
     Private Sub OKButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKButton.Click
-        ' And/Or do not short-circuit, so all four radius boxes are parsed even for unchecked
-        ' corners. Text that is not a number throws here rather than showing the message.
-        If (UpperLeftCheck.Checked And System.Double.Parse(UpperLeftRadius.Text) <= 0) _
-            Or (UpperRightCheck.Checked And System.Double.Parse(UpperRightRadius.Text) <= 0) _
-            Or (LowerLeftCheck.Checked And System.Double.Parse(LowerLeftRadius.Text) <= 0) _
-            Or (LowerRightCheck.Checked And System.Double.Parse(LowerRightRadius.Text) <= 0) Then
+        ' Only the radius boxes of checked corners are read. Text that is not a number counts as
+        ' no radius and shows the message.
+        Dim radius As Double
+        If (UpperLeftCheck.Checked AndAlso (Not System.Double.TryParse(UpperLeftRadius.Text, radius) OrElse radius <= 0)) _
+            OrElse (UpperRightCheck.Checked AndAlso (Not System.Double.TryParse(UpperRightRadius.Text, radius) OrElse radius <= 0)) _
+            OrElse (LowerLeftCheck.Checked AndAlso (Not System.Double.TryParse(LowerLeftRadius.Text, radius) OrElse radius <= 0)) _
+            OrElse (LowerRightCheck.Checked AndAlso (Not System.Double.TryParse(LowerRightRadius.Text, radius) OrElse radius <= 0)) Then
             MsgBox("Error: You must set a radius greater than zero for all selected curb returns.")
             Exit Sub
         End If
@@ -784,11 +785,13 @@ Public Class IntersectionForm
             Exit Sub
         End If
 
-        ' Text that is not a number is ignored and params.Radius keeps its previous value.
+        ' Text that is not a number, or a radius not greater than zero, is not kept: params.Radius
+        ' keeps its previous value.
         Try
             Dim radius As Double = Double.Parse(ctrl.Text)
             If radius <= 0 Then
                 MsgBox("Error: Radius must be greater than zero.")
+                Exit Sub
             End If
             params.Radius = radius
             ' A new radius moves the curve's ends, so the base elevations are recomputed for this

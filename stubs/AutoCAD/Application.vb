@@ -29,10 +29,12 @@ Namespace Autodesk.AutoCAD.ApplicationServices
     Public Class DocumentCollection
         Public Property MdiActiveDocument As Document
 
-        ''' <summary>Reads the drawing file and makes it the active document.</summary>
+        ''' <summary>Reads the drawing file in whole and makes it the active document, which can then
+        ''' be saved back to its file.</summary>
         Public Function Open(ByVal fileName As String) As Document
             Dim db As New Database(False, False)
             db.ReadDwgFile(fileName, IO.FileShare.ReadWrite, True, Nothing)
+            db.CloseInput(True)
             MdiActiveDocument = New Document(db, fileName)
             Return MdiActiveDocument
         End Function

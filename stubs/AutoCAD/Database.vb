@@ -200,6 +200,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend m_NextHandle As Long = 1
         Private m_BlockTable, m_Nod As Long
         Private ReadOnly m_TransactionManager As TransactionManager
+        ''' <summary>The drawing file read by ReadDwgFile, kept open until CloseInput or Dispose.</summary>
+        Private m_InputFile As String
 
         Public Sub New(ByVal buildDefaultDrawing As Boolean, ByVal noDocument As Boolean)
             m_TransactionManager = New TransactionManager(Me)
@@ -247,7 +249,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
+        ''' <summary>Refuses the file that this database still holds open as its input.</summary>
         Public Sub SaveAs(ByVal fileName As String, ByVal version As DwgVersion)
+            If m_InputFile = System.IO.Path.GetFullPath(fileName) Then Throw New Runtime.Exception(ErrorStatus.FileSharingViolation, fileName)
             Dim root As New XElement("Drawing",
                 New XAttribute("blockTable", m_BlockTable.ToString("X")),
                 New XAttribute("namedObjects", m_Nod.ToString("X")),
@@ -269,6 +273,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub ReadDwgFile(ByVal fileName As String, ByVal mode As System.IO.FileShare, ByVal allowCPConversion As Boolean, ByVal password As String)
             If Not System.IO.File.Exists(fileName) Then Throw New Runtime.Exception(ErrorStatus.FileNotFound, fileName)
             Dim root As XElement = XElement.Load(fileName)
+            m_InputFile = System.IO.Path.GetFullPath(fileName)
             m_Objects.Clear()
             m_BlockTable = Long.Parse(root.Attribute("blockTable").Value, NumberStyles.HexNumber)
             m_Nod = Long.Parse(root.Attribute("namedObjects").Value, NumberStyles.HexNumber)
@@ -283,7 +288,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_NextHandle = Math.Max(Long.Parse(Geo.Attr(root, "nextHandle", "1"), NumberStyles.HexNumber), If(m_Objects.Count = 0, 1, m_Objects.Keys.Max() + 1))
         End Sub
 
+        ''' <summary>Reads what is left of the drawing and closes its file.</summary>
+        Public Sub CloseInput(ByVal closeFile As Boolean)
+            If closeFile Then m_InputFile = Nothing
+        End Sub
+
         Public Sub Dispose() Implements IDisposable.Dispose
+            m_InputFile = Nothing
         End Sub
 
         ''' <summary>Gives the object the next handle and makes it part of this drawing.</summary>

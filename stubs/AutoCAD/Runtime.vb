@@ -10,6 +10,7 @@ Namespace Autodesk.AutoCAD.Runtime
         NullObjectId
         WrongDatabase
         FileNotFound
+        FileSharingViolation
     End Enum
 
     Public Class Exception

@@ -108,6 +108,10 @@ Public Class DistanceControl
         If DistanceEdit.Text = "" Then
             Return
         End If
+        ' Text left as shown keeps the exact distance, for example a picked one.
+        If DistanceEdit.Text = m_Distance.ToString(m_FormatString) Then
+            Return
+        End If
         Try
             ' VB converts the string to Double here; text that is not a number throws
             ' InvalidCastException.

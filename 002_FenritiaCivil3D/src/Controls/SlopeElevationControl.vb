@@ -186,10 +186,14 @@ Public Class SlopeElevationControl
         If m_bSetting Then
             Return
         End If
+        ' The box shows two decimals: text left as shown keeps the exact slope, so -0.0125 shown
+        ' as "-.01" stays -0.0125.
+        If SlopeEdit.Text = Format(m_Slope) Then
+            Return
+        End If
         Try
             ' VB converts the string to Double here; text that is not a number throws
-            ' InvalidCastException. The box shows two decimals, so leaving it stores the rounded
-            ' text: -0.0125 shows as "-.01" and becomes -0.01.
+            ' InvalidCastException.
             Slope = SlopeEdit.Text
             RaiseEvent SlopeChanged(Slope)
         Catch ex As System.InvalidCastException
@@ -204,6 +208,9 @@ Public Class SlopeElevationControl
             Return
         End If
         If m_bSetting Then
+            Return
+        End If
+        If ElevEdit.Text = Format(m_Elevation) Then
             Return
         End If
         Try
@@ -305,8 +312,8 @@ Public Class SlopeElevationControl
                     ed.WriteMessage("Error: invalid point.")
                 Else
                     PT2Zvalue = PtResult.Value.Z
-                    ' Start Z 10.0, end Z 9.8, distance in plan 10 gives slope 0.02.
-                    Me.Slope = (PT1Zvalue - PT2Zvalue) / dist
+                    ' Start Z 10.0, end Z 9.8, distance in plan 10 gives slope -0.02.
+                    Me.Slope = (PT2Zvalue - PT1Zvalue) / dist
                 End If
             Loop While dist < 0.00000001
 
@@ -383,16 +390,16 @@ Public Class SlopeElevationControl
     End Sub
 
     Private Sub SetTabOrder()
-        ' In right-to-left mode the indices 101-106 run in reverse, so Tab still moves across the
-        ' screen in reading order.
+        ' In right-to-left mode the rows are mirrored and keep the same indices, so Tab still moves
+        ' across the screen in reading order: the slope row from the right, then the elevation row.
         If RightToLeft <> RightToLeft.No Then
             DistanceControl1.TabIndex = 100
-            SlopeRadio.TabIndex = 106
-            SlopeEdit.TabIndex = 105
-            SlopeButton.TabIndex = 104
-            ElevRadio.TabIndex = 103
-            ElevEdit.TabIndex = 102
-            ElevButton.TabIndex = 101
+            SlopeRadio.TabIndex = 101
+            SlopeEdit.TabIndex = 102
+            SlopeButton.TabIndex = 103
+            ElevRadio.TabIndex = 104
+            ElevEdit.TabIndex = 105
+            ElevButton.TabIndex = 106
         Else
             DistanceControl1.TabIndex = 100
             SlopeRadio.TabIndex = 101

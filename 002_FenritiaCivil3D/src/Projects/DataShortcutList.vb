@@ -195,28 +195,29 @@ Public Class DataShortcutList
     End Function
 
     ''' <summary>
-    ''' Replaces the list with the file's contents. The loop stops once a shortcut's end leaves the
-    ''' reader on the Shortcuts end tag. If a parse fails, the shortcuts read so far stay in the
-    ''' list.
+    ''' Replaces the list with the file's contents. Shortcuts are read until the reader stands on
+    ''' an end tag, so an empty Shortcuts element gives an empty list. If a parse fails, the
+    ''' shortcuts read so far stay in the list, and the file is closed all the same.
     ''' </summary>
     Public Sub Load()
         Dim reader As XmlReader = XmlReader.Create(FileName)
+        Try
+            reader.ReadStartElement("ProjectInfo")
 
-        reader.ReadStartElement("ProjectInfo")
+            m_ProjectDescription = reader.ReadElementString("ProjectDesc")
 
-        m_ProjectDescription = reader.ReadElementString("ProjectDesc")
+            reader.ReadStartElement("Shortcuts")
 
-        reader.ReadStartElement("Shortcuts")
+            m_List.Clear()
 
-        m_List.Clear()
-
-        Do
-            Dim s As New DataShortcut
-            s.Load(reader)
-            m_List.Add(s)
-        Loop Until (reader.NodeType = XmlNodeType.EndElement)
-
-        reader.Close()
+            Do Until (reader.NodeType = XmlNodeType.EndElement)
+                Dim s As New DataShortcut
+                s.Load(reader)
+                m_List.Add(s)
+            Loop
+        Finally
+            reader.Close()
+        End Try
     End Sub
 
 

@@ -102,7 +102,8 @@ Public Class ProjectManagementInfo
                 reader = New XmlTextReader(Me.m_Path)
                 reader.XmlResolver = Nothing
                 reader.ReadStartElement("ProjectsSelectInfo")
-                reader.ReadStartElement("Server")
+                ' The reader stays on the Server element, whose attribute is read next.
+                reader.ReadToFollowing("Server")
 
                 m_ActiveProject = Long.Parse(reader.GetAttribute("activeProjectID"))
             Catch ex As Exception
