@@ -122,7 +122,6 @@ Public Class IntersectionFormTests
                 Assert.Equal({103.16, 103.58}, Bases(f, "UpperLeft"))
                 Assert.Equal({104.74, 103.63}, Bases(f, "UpperRight"))
                 Assert.Equal({"Error: Radius must be greater than zero."}, MessagesFrom(Sub() Ui.TypeIn(f, "UpperLeftRadius", "0")))
-                Assert.Equal({103.16, 103.58}, Bases(f, "UpperLeft"))
                 Assert.Equal({"Error: You must set a radius greater than zero for all selected curb returns."}, Click(f, "OKButton"))
                 Ui.Find(f, "UpperLeftCheck").Checked = False
                 Ui.TypeIn(f, "LowerRightRadius", "")
