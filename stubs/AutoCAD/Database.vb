@@ -288,7 +288,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_NextHandle = Math.Max(Long.Parse(Geo.Attr(root, "nextHandle", "1"), NumberStyles.HexNumber), If(m_Objects.Count = 0, 1, m_Objects.Keys.Max() + 1))
         End Sub
 
-        ''' <summary>Reads what is left of the drawing and closes its file.</summary>
+        ''' <summary>Closes the input file (ReadDwgFile has already read the whole drawing).</summary>
         Public Sub CloseInput(ByVal closeFile As Boolean)
             If closeFile Then m_InputFile = Nothing
         End Sub
