@@ -103,6 +103,11 @@ Public Class ProjectsTests
             Assert.Equal("jsmith", info.UserName)
             Assert.Equal("vault1", info.ActiveServer)
             Assert.Equal("Roads", info.ActiveVaultName)
+            ' Written without whitespace, the reader already stands on Server after its parent.
+            IO.File.WriteAllText(IO.Path.Combine(folder, "ProjectsSelectInfo.xml"),
+                "<ProjectsSelectInfo><Server name='VAULTSRV' activeProjectID='31'><Project name='Ring Road' /></Server></ProjectsSelectInfo>")
+            info.Load()
+            Assert.Equal(31L, info.ActiveProjectID)
         Finally
             Environment.SetEnvironmentVariable("ACAD_ROAMABLE_ROOT", old)
         End Try

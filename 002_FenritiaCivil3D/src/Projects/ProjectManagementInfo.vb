@@ -102,8 +102,9 @@ Public Class ProjectManagementInfo
                 reader = New XmlTextReader(Me.m_Path)
                 reader.XmlResolver = Nothing
                 reader.ReadStartElement("ProjectsSelectInfo")
-                ' The reader stays on the Server element, whose attribute is read next.
-                reader.ReadToFollowing("Server")
+                ' The reader stays on the first Server element, whose attribute is read next. Without
+                ' whitespace it already stands on Server, which ReadToFollowing would read past.
+                If Not reader.IsStartElement("Server") Then reader.ReadToFollowing("Server")
 
                 m_ActiveProject = Long.Parse(reader.GetAttribute("activeProjectID"))
             Catch ex As Exception
