@@ -213,7 +213,6 @@ Public Class CurbReturn
                            ByRef AlignmentStyle As Object, _
                            ByRef AlignmentLabelStyleSet As Object) As Boolean
         'Create the curb return and write details in the data base
-        Dim ThisDrawing As AcadApplication = Utilities.GetAcadApplication()
 
         If Not Compute(Primary, Secondary, params) Then Return False
         Try
@@ -247,7 +246,7 @@ Public Class CurbReturn
             Dim xrec As Xrecord = m_Parameters.CreateXrecord
             ' The alignment name is the key, so saving the same corner again replaces the earlier
             ' record.
-            curveReturnDictId = curveReturnDict.SetAt(ComputeAlignmentName(), xrec)
+            curveReturnDict.SetAt(ComputeAlignmentName(), xrec)
             trans.AddNewlyCreatedDBObject(xrec, True)
             trans.Commit()
         Catch ex As System.Exception
@@ -329,20 +328,17 @@ Public Class CurbReturn
     End Function
 
     Private Sub ComputeFillet(ByRef params As CurbReturnParameters, ByRef fillet As CurveParameters)
-        Dim doc As AcadApplication
-        Dim offIndex As Object
+        Dim crossingPoint As Object
         Dim ThePrimaryRoadway As IntersectionRoadway = m_PrimaryRoadway
         Dim TheSecondaryRoadway As IntersectionRoadway = m_SecondaryRoadway
-        Dim align1off, align1, off1, align1Width, align1Radius, align2Width, align2Radius, align2off, align2, tol As Double
+        Dim primaryStation, primarySide, off1, align1Width, align1Radius, align2Width, align2Radius, secondaryStation, secondarySide, tol As Double
         Dim pline1, pline2 As Autodesk.AutoCAD.Interop.Common.AcadLWPolyline
 
         tol = 0.001
 
-        doc = Utilities.GetAcadApplication()
-        Dim acadUtil As AcadUtility = doc.ActiveDocument.Utility
-        offIndex = ThePrimaryRoadway.Alignment.IntersectWith(TheSecondaryRoadway.Alignment, Autodesk.AutoCAD.Interop.Common.AcExtendOption.acExtendNone)
-        ThePrimaryRoadway.Alignment.StationOffsetEx(offIndex(0), offIndex(1), tol, align1off, off1)
-        TheSecondaryRoadway.Alignment.StationOffsetEx(offIndex(0), offIndex(1), tol, align2off, off1)
+        crossingPoint = ThePrimaryRoadway.Alignment.IntersectWith(TheSecondaryRoadway.Alignment, Autodesk.AutoCAD.Interop.Common.AcExtendOption.acExtendNone)
+        ThePrimaryRoadway.Alignment.StationOffsetEx(crossingPoint(0), crossingPoint(1), tol, primaryStation, off1)
+        TheSecondaryRoadway.Alignment.StationOffsetEx(crossingPoint(0), crossingPoint(1), tol, secondaryStation, off1)
 
         pline1 = Nothing
         pline2 = Nothing
@@ -351,29 +347,28 @@ Public Class CurbReturn
         ' zero, giving zero offsets.
         Select Case params.Location
             Case CurbReturnEnum.MainRightSecondaryLeft
-                align1 = 1
-                align2 = -1
+                primarySide = 1
+                secondarySide = -1
             Case CurbReturnEnum.MainRightSecondaryRight
-                align1 = 1
-                align2 = 1
+                primarySide = 1
+                secondarySide = 1
             Case CurbReturnEnum.MainLeftSecondaryLeft
-                align1 = -1
-                align2 = -1
+                primarySide = -1
+                secondarySide = -1
             Case CurbReturnEnum.MainLeftSecondaryRight
-                align1 = -1
-                align2 = 1
+                primarySide = -1
+                secondarySide = 1
         End Select
-        align1Width = params.PrimaryWidth * align1
-        align1Radius = params.Radius * align1
+        align1Width = params.PrimaryWidth * primarySide
+        align1Radius = params.Radius * primarySide
 
-        align2Width = params.SecondaryWidth * align2
-        align2Radius = params.Radius * align2
+        align2Width = params.SecondaryWidth * secondarySide
+        align2Radius = params.Radius * secondarySide
 
         Try
             pline1 = ThePrimaryRoadway.Alignment.GetLWPolyline
             pline2 = TheSecondaryRoadway.Alignment.GetLWPolyline
 
-            Dim doc2 As AcadApplication = Utilities.GetAcadApplication()
             Dim db As Database = HostApplicationServices.WorkingDatabase
             Dim tm As TransactionManager = db.TransactionManager
             Dim trans As Transaction = tm.StartTransaction()
@@ -381,45 +376,36 @@ Public Class CurbReturn
             Dim poly1off1 As Polyline = Nothing
             Dim poly2 As Polyline = Nothing
             Dim poly2off1 As Polyline = Nothing
-            Dim n As Integer
             Try
 
                 Dim Handle1, Handle2 As String
-                Dim ObjectIndex1, ObjectIndex2 As ObjectId
+                Dim ObjectId1, ObjectId2 As ObjectId
                 Dim objs As DBObjectCollection
                 Dim Entity1, Entity2 As Polyline
                 Handle1 = pline1.Handle
-                ObjectIndex1 = GetObjectId(db, Handle1)
-                Entity1 = trans.GetObject(ObjectIndex1, OpenMode.ForRead)
+                ObjectId1 = GetObjectId(db, Handle1)
+                Entity1 = trans.GetObject(ObjectId1, OpenMode.ForRead)
                 ' Offsetting by the width gives the kerb line. Offsetting that by the radius gives
                 ' a line whose crossing with the other one is the arc centre, a radius away from
                 ' both kerb lines. The sign set above picks the side of each alignment.
                 objs = Entity1.GetOffsetCurves(align1Width)
-                For n = 1 To objs.Count - 1
-                Next n
                 poly1 = objs.Item(0)
                 objs = poly1.GetOffsetCurves(align1Radius)
-                For n = 1 To objs.Count - 1
-                Next n
                 poly1off1 = objs.Item(0)
 
                 Handle2 = pline2.Handle
-                ObjectIndex2 = GetObjectId(db, Handle2)
-                Entity2 = trans.GetObject(ObjectIndex2, OpenMode.ForRead)
+                ObjectId2 = GetObjectId(db, Handle2)
+                Entity2 = trans.GetObject(ObjectId2, OpenMode.ForRead)
                 objs = Entity2.GetOffsetCurves(align2Width)
-                For n = 1 To objs.Count - 1
-                Next n
                 poly2 = objs.Item(0)
                 objs = poly2.GetOffsetCurves(align2Radius)
-                For n = 1 To objs.Count - 1
-                Next n
                 poly2off1 = objs.Item(0)
-                Dim points3 As New Point3dCollection
+                Dim crossingPoints As New Point3dCollection
                 ' Only the first crossing is used. If there is none, Item(0) throws and the fillet
                 ' is set to Nothing.
-                poly1off1.IntersectWith(poly2off1, Intersect.OnBothOperands, points3, 0, 0)
+                poly1off1.IntersectWith(poly2off1, Intersect.OnBothOperands, crossingPoints, 0, 0)
 
-                Dim theintpt As Point3d = points3.Item(0)
+                Dim theintpt As Point3d = crossingPoints.Item(0)
                 Dim PC, PT As Point3d
 
                 ' The points on each kerb line closest to the centre are the tangent points of the
@@ -434,8 +420,8 @@ Public Class CurbReturn
                 ThePrimaryRoadway.Alignment.StationOffsetEx(fillet.PC(0), fillet.PC(1), tol, fillet.PCStation, off1)
                 TheSecondaryRoadway.Alignment.StationOffsetEx(fillet.PT(0), fillet.PT(1), tol, fillet.PTStation, off1)
                 fillet.Clockwise = IsClockwise(ThePrimaryRoadway.Alignment, params.Location, fillet.PC, fillet.PT)
-                fillet.PrimaryStation = align1off
-                fillet.SecondaryStation = align2off
+                fillet.PrimaryStation = primaryStation
+                fillet.SecondaryStation = secondaryStation
                 If params.PrimaryElevationMethod = ElevationMethodEnum.BySlope Then
                     ' BySlope adds slope times width to the centreline elevation at the PC. For
                     ' example, 100.00 + (-0.02 * 12) gives 99.76. ByElevation uses the parameter
@@ -494,9 +480,6 @@ Public Class CurbReturn
                                      ByVal Layer As String, ByVal AlignmentStyle As Object, ByVal AlignmentLabelStyleSet As Object) _
     As Autodesk.AECC.Interop.Land.AeccAlignment
 
-        Dim doc As AcadApplication
-        doc = Utilities.GetAcadApplication()
-        Dim acadUtil As AcadUtility = doc.ActiveDocument.Utility
         Dim CurbReturnAlignName As String = ComputeAlignmentName()
         Dim align As AeccAlignment = Nothing
         Try
@@ -513,10 +496,9 @@ Public Class CurbReturn
         ' Nothing is returned when the alignment could neither be found nor added.
         If IsNothing(align) Then Return align
         Try
-            Dim arc As AeccAlignmentArc
             ' A failure to add the arc is shown, and the alignment is still returned, possibly
             ' with no entities.
-            arc = align.Entities.AddFixedCurve6(m_CurveParams.PC, m_CurveParams.PT, m_CurveParams.Radius, m_CurveParams.Clockwise)
+            align.Entities.AddFixedCurve6(m_CurveParams.PC, m_CurveParams.PT, m_CurveParams.Radius, m_CurveParams.Clockwise)
         Catch ex As System.Exception
             MsgBox(ex.Message)
         End Try
