@@ -135,7 +135,7 @@ Partial Public Class Utilities
                     Dim Block As BlockReference
                     ' The block must already be defined in this drawing. An unknown name fails
                     ' here, before any row is read, and nothing is committed.
-                    Dim Idb As ObjectId = bt(BlockName)
+                    Dim blockId As ObjectId = bt(BlockName)
 
                     Dim xpoint As Object = Nothing
                     Dim ypoint As Object = Nothing
@@ -146,52 +146,52 @@ Partial Public Class Utilities
                             Continue While
                         End If
 
-                        Dim xx As Double
+                        Dim x As Double
                         ' String values are parsed with Double.Parse in the current culture. Other
                         ' values are converted directly.
                         If xpoint.GetType Is GetType(String) Then
                             If xpoint = "" Then
                                 Continue While
                             Else
-                                xx = Double.Parse(xpoint)
+                                x = Double.Parse(xpoint)
                             End If
                         Else
-                            xx = CDbl(xpoint)
+                            x = CDbl(xpoint)
                         End If
 
-                        Dim yy As Double
+                        Dim y As Double
                         If (ypoint.GetType Is GetType(String)) Then
                             If ypoint = "" Then
                                 Continue While
                             Else
-                                yy = Double.Parse(ypoint)
+                                y = Double.Parse(ypoint)
                             End If
                         Else
-                            yy = ypoint
+                            y = ypoint
                         End If
 
-                        Dim zz As Double
+                        Dim z As Double
                         ' Z may be the default value that GetCoordinates stored as a string.
                         If (zpoint.GetType Is GetType(String)) Then
-                            zz = Double.Parse(zpoint)
+                            z = Double.Parse(zpoint)
                         Else
-                            zz = zpoint
+                            z = zpoint
                         End If
 
                         'Insert block
-                        Dim loc As Point3d = New Point3d(xx, yy, zz)
-                        Block = New BlockReference(loc, Idb)
+                        Dim loc As Point3d = New Point3d(x, y, z)
+                        Block = New BlockReference(loc, blockId)
                         btr.AppendEntity(Block)
                         tr.AddNewlyCreatedDBObject(Block, True)
 
                         'Change attribute values in block
-                        Dim btr1 As BlockTableRecord = tr.GetObject(Idb, OpenMode.ForRead)
+                        Dim blockDef As BlockTableRecord = tr.GetObject(blockId, OpenMode.ForRead)
 
                         ' Each AttributeDefinition gets an AttributeReference. The reference is
                         ' created with no rotation at unit scale, so the definition's offset is
                         ' simply added, e.g. an insertion at (100,50,0) with a definition at
                         ' (2,1,0) gives (102,51,0).
-                        For Each id As ObjectId In btr1
+                        For Each id As ObjectId In blockDef
                             Dim dbobj As Entity = tr.GetObject(id, OpenMode.ForRead)
                             If TypeOf dbobj Is AttributeDefinition Then
                                 Dim attdef As AttributeDefinition = dbobj
@@ -209,18 +209,18 @@ Partial Public Class Utilities
                                     ' tag or a null map fails the lookup. The inner catch skips that
                                     ' attribute, and the block and the other rows are still added.
                                     key = map.Get(attdef.Tag)
-                                    Dim str As Object = reader.Item(key)
-                                    If str Is DBNull.Value Then
+                                    Dim value As Object = reader.Item(key)
+                                    If value Is DBNull.Value Then
                                         Throw New System.ApplicationException("tag not found")
                                     End If
 
-                                    attrib.TextString = str.ToString()
+                                    attrib.TextString = value.ToString()
                                     attrib.Height = attdef.Height
                                     attrib.FieldLength = attdef.FieldLength
                                     ' The attribute is appended to its reference before the
                                     ' transaction registers it, in the same order as the block
                                     ' itself above.
-                                    Dim id2 As ObjectId = Block.AttributeCollection.AppendAttribute(attrib)
+                                    Block.AttributeCollection.AppendAttribute(attrib)
                                     tr.AddNewlyCreatedDBObject(attrib, True)
                                 Catch ex As System.Exception
                                 End Try
@@ -238,7 +238,6 @@ Partial Public Class Utilities
 
 
         Public Shared Sub Test()
-            Dim setting = ""
             Try
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Finally

@@ -89,9 +89,9 @@ Partial Public Class Utilities
                     Else
                         ' The COM document maps objects by the legacy integer id, so OldId is
                         ' passed rather than the ObjectId itself.
-                        Dim com1 = AeccDoc.ObjectIdToObject(profileViewID.OldId)
-                        If TypeOf com1 Is Aecc.Land.AeccProfileView Then
-                            profileView = com1
+                        Dim selectedObject = AeccDoc.ObjectIdToObject(profileViewID.OldId)
+                        If TypeOf selectedObject Is Aecc.Land.AeccProfileView Then
+                            profileView = selectedObject
                             ed.WriteMessage(vbCrLf & profileView.Name & " Selected" & vbCrLf)
                         Else
                             ' A wrong object type leaves profileView as Nothing, so the user is
@@ -118,9 +118,9 @@ Partial Public Class Utilities
                     If alignID = ObjectId.Null Then
                         Exit Function
                     Else
-                        Dim com1 = AeccDoc.ObjectIdToObject(alignID.OldId)
-                        If TypeOf com1 Is Aecc.Land.AeccAlignment Then
-                            align = com1
+                        Dim selectedObject = AeccDoc.ObjectIdToObject(alignID.OldId)
+                        If TypeOf selectedObject Is Aecc.Land.AeccAlignment Then
+                            align = selectedObject
                             ed.WriteMessage(vbCrLf & align.Name & " Selected" & vbCrLf)
                         Else
                             ed.WriteMessage(vbCrLf & "Error: Selected object is not an alignment.")
@@ -144,9 +144,9 @@ Partial Public Class Utilities
                     If strucID = ObjectId.Null Then
                         Exit Function
                     Else
-                        Dim com1 = AeccDoc.ObjectIdToObject(strucID.OldId)
-                        If TypeOf com1 Is Aecc.Pipe.AeccStructure Then
-                            struc = com1
+                        Dim selectedObject = AeccDoc.ObjectIdToObject(strucID.OldId)
+                        If TypeOf selectedObject Is Aecc.Pipe.AeccStructure Then
+                            struc = selectedObject
                             ed.WriteMessage(vbCrLf & struc.Name & " Selected" & vbCrLf)
                         Else
                             ed.WriteMessage(vbCrLf & "Error: Selected object is not a structure.")
@@ -177,9 +177,9 @@ Partial Public Class Utilities
                     If prcID = ObjectId.Null Then
                         Exit Function
                     Else
-                        Dim com1 = AeccDoc.ObjectIdToObject(prcID.OldId)
-                        If TypeOf com1 Is Aecc.Land.AeccParcel Then
-                            prc = com1
+                        Dim selectedObject = AeccDoc.ObjectIdToObject(prcID.OldId)
+                        If TypeOf selectedObject Is Aecc.Land.AeccParcel Then
+                            prc = selectedObject
                             ed.WriteMessage(vbCrLf & prc.Name & " Selected" & vbCrLf)
                         Else
                             ed.WriteMessage(vbCrLf & "Error: Selected object is not a parcel.")

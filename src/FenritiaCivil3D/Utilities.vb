@@ -52,17 +52,14 @@ Partial Public Class Utilities
     ''' 4294967301. Any bits of low above 32 are ORed into the high half too.
     ''' </summary>
     Public Shared Function ToLong(ByVal low As Long, ByVal high As Long) As Long
-        Dim result, highPart As Long
+        Dim highPart As Long
         highPart = high << 32
-        result = low Or highPart
-        Return result
+        Return low Or highPart
     End Function
 
     Public Shared Function CreateHandle(ByVal low As Long, ByVal high As Long) As Handle
-        Dim hdl As Handle
         Dim value As Long = ToLong(low, high)
-        hdl = New Handle(value)
-        Return hdl
+        Return New Handle(value)
     End Function
 
     ''' <summary>
@@ -117,7 +114,6 @@ Partial Public Class Utilities
     ''' targetobj's id and handle.
     ''' </summary>
     Public Shared Sub CopyProfile(ByVal srcobj As Object, ByVal targetobj As Object)
-        Dim map As New Dictionary(Of Object, Object)
         CopyObject(srcobj, targetobj)
     End Sub
 
@@ -163,8 +159,8 @@ Partial Public Class Utilities
             Dim ownerId, newId As ObjectId
             Dim targetObj As DBObject
             Dim targetId As ObjectId = targetDb.GetObjectId(False, targetHandle, 0)
-            ' openErased is True, so a target that is already erased can still be opened and
-            ' replaced.
+            ' forceOpenOnLockedLayer is True, so a target on a locked layer can still be opened;
+            ' openErased is False, so an erased target is not.
             targetObj = tr.GetObject(targetId, OpenMode.ForWrite, False, True)
             ownerId = targetObj.OwnerId
             newId = WblockObject(srcdb, sourceHandle, ownerId, drc)
