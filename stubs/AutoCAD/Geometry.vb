@@ -51,13 +51,6 @@ Namespace Autodesk.AutoCAD.Geometry
         End Property
     End Structure
 
-    Public Structure Tolerance
-        Public ReadOnly EqualVector, EqualPoint As Double
-        Public Sub New(ByVal equalVector As Double, ByVal equalPoint As Double)
-            Me.EqualVector = equalVector : Me.EqualPoint = equalPoint
-        End Sub
-    End Structure
-
     Public Class Point3dCollection
         Inherits List(Of Point3d)
     End Class

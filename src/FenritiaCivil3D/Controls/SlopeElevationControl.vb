@@ -293,7 +293,6 @@ Public Class SlopeElevationControl
             pt1 = PtResult.Value.Convert2d(plane)
 
             Dim PT1Zvalue As Double = PtResult.Value.Z
-            Dim tolerance As New Autodesk.AutoCAD.Geometry.Tolerance(0.000001, 0.000001)
 
             Dim PT2Zvalue As Double
             ' Asks again while the end point matches the start in plan. A cancelled pick leaves

@@ -65,7 +65,7 @@ Public Class DataShortcut
     Public Sub New( _
         ByVal vaultpath As String, _
         ByVal name As String, _
-        ByVal objType As String, ByVal hdl As Handle, ByVal fId As Long, ByVal ph As Handle)
+        ByVal objType As String, ByVal hdl As Handle, ByVal fId As Long, ByVal parentHandle As Handle)
 
         SetDefaults()
 
@@ -80,14 +80,14 @@ Public Class DataShortcut
 
         Me.ObjectHandle = hdl
         m_FileId = fId
-        Me.ParentHandle = ph
+        Me.ParentHandle = parentHandle
 
     End Sub
 
 #End Region
 
 
-#Region "Class Instance Myproperties"
+#Region "Class Instance Properties"
 
     Public ReadOnly Property IsValid() As Boolean
         Get
@@ -260,11 +260,11 @@ Public Class DataShortcut
         writer.WriteStartElement("DisplayProperties")
         writer.WriteAttributeString("layer", m_Layer)
         writer.WriteAttributeString("useLayer", m_UseLayer.ToString())
-        writer.WriteAttributeString("color", m_Color.ToString())
+        writer.WriteAttributeString("color", m_Color)
         writer.WriteAttributeString("useColor", m_UseColor.ToString())
         writer.WriteAttributeString("lineType", m_LineType)
         writer.WriteAttributeString("useLineType", m_UseLineType.ToString())
-        writer.WriteAttributeString("lineWeight", m_LineWeight.ToString())
+        writer.WriteAttributeString("lineWeight", m_LineWeight)
         writer.WriteAttributeString("useLineWeight", m_UseLineWeight.ToString())
         writer.WriteEndElement()
 
@@ -283,8 +283,8 @@ Public Class DataShortcut
 
 
     ''' <summary>
-    ''' Only the use flags and display properties get defaults; names, handles, FileId and
-    ''' description stay unset. useHandle defaults to -1 and the other flags to 0.
+    ''' Only the version, the use flags and display properties get defaults; names, handles,
+    ''' FileId and description stay unset. useHandle defaults to -1 and the other flags to 0.
     ''' </summary>
     Protected Sub SetDefaults()
         m_IsValid = False

@@ -40,7 +40,7 @@ Public Class DataShortcutList
 #End Region
 
 
-#Region "Class Instance Myproperties"
+#Region "Class Instance Properties"
 
     ' The name of the file containing the list
     Public Property FileName() As String
