@@ -237,10 +237,9 @@ Public Class IntersectionForm
         Dim pdr As PromptDoubleResult
         Dim ppr As PromptPointResult
         Dim ppo As PromptPointOptions
-        Dim su As AcadUtility = Utilities.GetAcadApplication.ActiveDocument.Utility
-        Dim zero As Double
-        Dim X As Double
-        Dim Y As Double
+        Dim station As Double
+        Dim primaryOffset As Double
+        Dim secondaryOffset As Double
 
         ppo = New PromptPointOptions(vbCrLf & "Click a point to select the nearest curb return: ")
         ' AllowNone lets Enter with no point end the loop, as does any other non-OK status.
@@ -256,13 +255,13 @@ Public Class IntersectionForm
         ppr = ed.GetPoint(ppo)
         While ppr.Status = PromptStatus.OK
 
-            ' Only the offset is kept: X is the offset from the primary alignment, Y from the
-            ' secondary; the station goes into zero and is ignored.
-            Alignment1Combo.SelectedItem.StationOffsetEx(ppr.Value.X, ppr.Value.Y, 0.001, zero, X)
-            Alignment2Combo.SelectedItem.StationOffsetEx(ppr.Value.X, ppr.Value.Y, 0.001, zero, Y)
+            ' Only the offsets from the primary and the secondary alignment are kept; the station
+            ' is ignored.
+            Alignment1Combo.SelectedItem.StationOffsetEx(ppr.Value.X, ppr.Value.Y, 0.001, station, primaryOffset)
+            Alignment2Combo.SelectedItem.StationOffsetEx(ppr.Value.X, ppr.Value.Y, 0.001, station, secondaryOffset)
             ' An offset of exactly 0 means the point lies on a centerline and cannot decide a
             ' quadrant.
-            If Y = 0 Or X = 0 Then
+            If secondaryOffset = 0 Or primaryOffset = 0 Then
                 MsgBox("Error: Invalid point")
             Else
                 ' The radius prompt repeats until a number is accepted.
@@ -270,10 +269,11 @@ Public Class IntersectionForm
                     pdr = ed.GetDouble(pdo)
                 Loop While pdr.Status <> PromptStatus.OK
 
-                ' The signs of the two offsets choose the corner: X < 0 and Y < 0 is upper left, X
-                ' < 0 and Y >= 0 upper right, X >= 0 and Y < 0 lower left, otherwise lower right.
-                If X < 0 Then
-                    If Y < 0 Then
+                ' The signs of the two offsets choose the corner: both negative is upper left, a
+                ' negative primary offset only upper right, a negative secondary offset only lower
+                ' left, otherwise lower right.
+                If primaryOffset < 0 Then
+                    If secondaryOffset < 0 Then
                         UpperLeftCheck.Checked = True
                         ' The Double is converted to text implicitly. Setting Text does not raise
                         ' Leave, so the radius is also stored in the parameters directly.
@@ -285,7 +285,7 @@ Public Class IntersectionForm
                         m_UpperRight.Radius = pdr.Value
                     End If
                 Else
-                    If Y < 0 Then
+                    If secondaryOffset < 0 Then
                         LowerLeftCheck.Checked = True
                         LowerLeftRadius.Text = pdr.Value
                         m_LowerLeft.Radius = pdr.Value
@@ -835,8 +835,8 @@ Public Class IntersectionForm
             Return Nothing
         End If
 
-        Dim l As AeccAlignmentArc = align.Entities.Item(0)
-        Return l.Radius
+        Dim arc As AeccAlignmentArc = align.Entities.Item(0)
+        Return arc.Radius
     End Function
 
     Private Sub DisplayValues(ByVal ctrl As SlopeElevationControl, _
@@ -867,7 +867,6 @@ Public Class IntersectionForm
         Dim align As AeccAlignment
         Dim radius As Double
         Dim db As Autodesk.AutoCAD.DatabaseServices.Database
-        Dim ed As Autodesk.AutoCAD.EditorInput.Editor
 
         ' Cleared first, so a corner with no stored return ends unchecked.
         SetCheckBoxes(False)
@@ -875,8 +874,6 @@ Public Class IntersectionForm
         db = HostApplicationServices.WorkingDatabase
         Dim tm As Autodesk.AutoCAD.DatabaseServices.TransactionManager = db.TransactionManager
         Dim trans As Transaction = tm.StartTransaction
-
-        ed = Autodesk.AutoCAD.ApplicationServices.Application.DocumentManager.MdiActiveDocument.Editor
 
         Try
             Dim dict As DBDictionary
